@@ -23,10 +23,11 @@ Public Class Form1
 
     Private isR As Boolean = False
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        stat.BackColor = System.Drawing.Color.PaleGreen
-        stat.Text = "Server: Beží"
-        Button1.Text = "Zastavit"
         If isR Then
+            tListener.Stop()
+            stat.BackColor = System.Drawing.Color.IndianRed
+            stat.Text = "Server: Neběží"
+            Button1.Text = "Spustit server"
             ' enable settings
             PortSrv.Enabled = True
             PortCom.Enabled = True
@@ -37,6 +38,9 @@ Public Class Form1
             PortSrv.Enabled = False
             PortCom.Enabled = False
             Proto.Enabled = False
+            stat.BackColor = System.Drawing.Color.PaleGreen
+            stat.Text = "Server: Beží"
+            Button1.Text = "Zastavit"
             ' The combo text "1" to "6" converts to the integer port number, e.g. "3" becomes 3.
             ComPort = PortCom.Text
             ' Index 0 is "Continous" and 1 is "CAS".
@@ -60,6 +64,7 @@ Public Class Form1
     Public Sub StartServer()
         ' Start blocks on AcceptTcpClient forever, so it runs off the UI thread.
         t = New Thread(New ThreadStart(AddressOf Start))
+        t.IsBackground = True
         t.Start()
 
 
@@ -84,7 +89,12 @@ Public Class Form1
         Do
 
             i += 1
-            Motcp = tListener.AcceptTcpClient()
+            Try
+                Motcp = tListener.AcceptTcpClient()
+            Catch ex As SocketException
+                ' The listener was stopped by "Zastavit".
+                Exit Sub
+            End Try
             Dim client As New handleClinet
             ' Connections are numbered "1", "2" and so on in accept order.
             client.startClient(Motcp, Convert.ToString(i))
@@ -288,19 +298,6 @@ Public Class Form1
 
         ' The "+" prefix matches any host name. Prefixes must end with "/".
         Listery.Add("http://+:" & myPort & "/")
-
-        Dim zajimave As String = System.Net.Dns.GetHostName
-
-        Dim Vlastnosti As IPHostEntry = System.Net.Dns.GetHostByName(zajimave)
-
-
-        Listery.Add("http://" & zajimave & ":" & myPort & "/")
-
-        For Each skutecna_ip As System.Net.IPAddress In Vlastnosti.AddressList
-
-            Listery.Add("http://" & skutecna_ip.ToString & ":" & myPort & "/")
-
-        Next
 
 
         For Each s As String In Listery
