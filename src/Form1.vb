@@ -62,7 +62,7 @@ Public Class Form1
     End Sub
 
     Public Sub StartServer()
-        ' Start blocks on AcceptTcpClient forever, so it runs off the UI thread.
+        ' Start blocks on AcceptTcpClient until "Zastavit" stops the listener, so it runs off the UI thread.
         t = New Thread(New ThreadStart(AddressOf Start))
         t.IsBackground = True
         t.Start()
