@@ -2,7 +2,7 @@
 # Stand-in for the scale on a serial port (a device, not rebuilt): it opens a pseudo-terminal,
 # links PATH to it and speaks PROTOCOL (CAS or Continous) with WEIGHT.
 # Usage: python3 stubs/scale.py PATH PROTOCOL WEIGHT
-import fcntl, os, pty, select, struct, sys, termios, time, tty
+import fcntl, os, pty, struct, sys, termios, time, tty
 
 path, protocol, weight = sys.argv[1], sys.argv[2], float(sys.argv[3])
 master, slave = pty.openpty()

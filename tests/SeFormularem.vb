@@ -9,7 +9,7 @@ Public MustInherit Class SeFormularem
     Implements IDisposable
 
     Protected ReadOnly f As New Form1
-    Private vahy As New List(Of Process)
+    Private stojan As Process
 
     Sub New()
         f.Show()
@@ -32,7 +32,7 @@ Public MustInherit Class SeFormularem
         Dim com As String = IO.Path.Combine(Environment.CurrentDirectory, "COM1")
         IO.File.Delete(com)
         Dim skript As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/scale.py")
-        vahy.Add(Process.Start(New ProcessStartInfo("python3", String.Join(" ", skript, com, protokol, hodnota)) With {.UseShellExecute = False}))
+        stojan = Process.Start(New ProcessStartInfo("python3", String.Join(" ", skript, com, protokol, hodnota)) With {.UseShellExecute = False})
         Dim konec As Date = Now.AddSeconds(10)
         Do Until IO.File.Exists(com) OrElse Now > konec
             Threading.Thread.Sleep(50)
@@ -67,9 +67,7 @@ Public MustInherit Class SeFormularem
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p As Process In vahy
-            p.Kill()
-        Next
+        If stojan IsNot Nothing Then stojan.Kill()
         If Ovladac("Button1").Text = "Zastavit" Then Ovladac("Button1").PerformClick()
         f.Dispose()
     End Sub
