@@ -85,7 +85,13 @@ Public Class Form1
     Private Sub Start()
         Dim i As Integer = 0
         tListener = New TcpListener(Net.IPAddress.Any, myPort)
-        tListener.Start()
+        Try
+            tListener.Start()
+        Catch ex As SocketException
+            ' The port is taken or not allowed; "Zastavit" then lets another port be chosen.
+            MsgBox("Nelze poslouchat na portu " & Format(myPort, "") & "!", MsgBoxStyle.Information)
+            Exit Sub
+        End Try
         Do
 
             i += 1

@@ -43,6 +43,18 @@ Public Class ServerTests
 
     <Fact>
     Sub StopFreesThePortAndStartServesAgain()
+        ' A port that is taken is reported in a box, and the window stays.
+        Dim jiny As New TcpListener(Net.IPAddress.Any, 8080)
+        jiny.Start()
+        Spust()
+        Dim konec As Date = Now.AddSeconds(10)
+        Do Until Application.OpenForms.Count > 1 OrElse Now > konec
+            Threading.Thread.Sleep(50)
+        Loop
+        Dim hlaseni As Form = Application.OpenForms(1)
+        hlaseni.Invoke(New MethodInvoker(AddressOf hlaseni.Close))
+        jiny.Stop()
+        Ovladac("Button1").PerformClick()
         Spust()
         Assert.Contains("Nový požadavek", Ziskej("/"))
         Ovladac("Button1").PerformClick()
