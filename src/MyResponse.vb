@@ -7,6 +7,8 @@ Class MyResponse
     Private Const htmlFooter As String = "</body></html>"
     Private Const firstForm As String = "<html><head><title>Scale WWW DEMO</title><meta http-equiv='content-type' content='text/html; charset=utf-8'></head><body><h1>Nový požadavek</h1><form enctype='application/x-www-form-urlencoded' method='post'><input type='hidden' name='action' value='novypoz'><input type='submit' value='Nový požadavek'></form></body></html>"
 
+    Private Shared ReadOnly logZamek As New Object
+
     Friend t As System.Threading.Thread
     Friend RetVal As Boolean
     Friend clientSocket As System.Net.Sockets.TcpClient
@@ -103,12 +105,15 @@ Class MyResponse
                             Next
 
                             Try
-                                Dim oWr As New StreamWriter("log.txt", True)
-                                oWr.Write(logStr)
-                                oWr.Close()
-                                oWr.Dispose()
+                                ' Each client has its own thread, so one at a time appends to log.txt.
+                                SyncLock logZamek
+                                    Dim oWr As New StreamWriter("log.txt", True)
+                                    oWr.Write(logStr)
+                                    oWr.Close()
+                                    oWr.Dispose()
+                                End SyncLock
                             Catch ex As Exception
-                                MsgBox("Nepodařilo se uložit data")
+                                serverResponse = "<html><head><title>Scale WWW DEMO</title><meta http-equiv='content-type' content='text/html; charset=utf-8'></head><body><h1>Nepodařilo se uložit data</h1><form enctype='application/x-www-form-urlencoded' method='post'><input type='submit' value='Zpět'></form></body></html>"
                             End Try
                         Else
                             serverResponse = firstForm

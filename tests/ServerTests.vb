@@ -31,6 +31,12 @@ Public Class ServerTests
         Dim pridano As String = IO.File.ReadAllText("log.txt").Substring(pred.Length)
         Assert.StartsWith("Požadavek " & Now.ToLongDateString & vbCrLf, pridano)
         Assert.Contains("vaha : 12.5" & vbCrLf & "radek1 : Novák" & vbCrLf & "radek2 : b" & vbCrLf & "radek3 : c" & vbCrLf, pridano)
+        ' A log that another writer holds is not written, and the answer says so.
+        Using New IO.FileStream("log.txt", IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.None)
+            Dim odpoved As String = Posli("action=savepoz&vaha=12.5&radek1=a&radek2=b&radek3=c")
+            Assert.Contains("<h1>Nepodařilo se uložit data</h1>", odpoved)
+            Assert.DoesNotContain("uložen", odpoved)
+        End Using
     End Sub
 
     <Fact>
