@@ -29,6 +29,12 @@ Class MyResponse
                 Dim bytesRead As Integer = networkStream.Read(bytesFrom, 0, Math.Min(bytesFrom.Length, clientSocket.ReceiveBufferSize))
 
                 dataFromClient = System.Text.Encoding.ASCII.GetString(bytesFrom, 0, bytesRead)
+                ' A body that comes after the headers, in a later segment, is read on up to its Content-Length.
+                Dim delka As Match = Regex.Match(dataFromClient, "Content-Length: *(\d+)", RegexOptions.IgnoreCase)
+                Do While delka.Success AndAlso bytesRead > 0 AndAlso dataFromClient.Length < dataFromClient.IndexOf(vbCrLf & vbCrLf) + 4 + CInt(delka.Groups(1).Value)
+                    bytesRead = networkStream.Read(bytesFrom, 0, Math.Min(bytesFrom.Length, clientSocket.ReceiveBufferSize))
+                    dataFromClient &= System.Text.Encoding.ASCII.GetString(bytesFrom, 0, bytesRead)
+                Loop
                 Dim radky() As String = dataFromClient.Split(Chr(13))
                 Dim hdr() As String = radky(0).Split(" "c)
 

@@ -39,8 +39,8 @@ Public MustInherit Class SeFormularem
         Loop
     End Sub
 
-    ' Connects once the server thread listens, sends the request in one write and reads the answer.
-    Public Shared Function Http(pozadavek As String, Optional port As Integer = 8080) As String
+    ' Connects once the server thread listens, sends the request, then any body in a later write, and reads the answer.
+    Public Shared Function Http(pozadavek As String, Optional port As Integer = 8080, Optional pozdeji As String = "") As String
         Dim c As TcpClient = Nothing
         Dim konec As Date = Now.AddSeconds(10)
         Do Until c IsNot Nothing
@@ -54,6 +54,11 @@ Public MustInherit Class SeFormularem
             c.ReceiveTimeout = 10000
             Dim b() As Byte = Text.Encoding.ASCII.GetBytes(pozadavek)
             c.GetStream.Write(b, 0, b.Length)
+            If pozdeji <> "" Then
+                Threading.Thread.Sleep(200)
+                b = Text.Encoding.ASCII.GetBytes(pozdeji)
+                c.GetStream.Write(b, 0, b.Length)
+            End If
             Return New IO.StreamReader(c.GetStream, Text.Encoding.UTF8).ReadToEnd()
         End Using
     End Function
@@ -62,8 +67,9 @@ Public MustInherit Class SeFormularem
         Return Http("GET " & cesta & " HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf, port)
     End Function
 
-    Public Shared Function Posli(telo As String) As String
-        Return Http("POST / HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & "Content-Length: " & telo.Length & vbCrLf & vbCrLf & telo)
+    Public Shared Function Posli(telo As String, Optional zvlast As Boolean = False) As String
+        Dim hlavicky As String = "POST / HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & "Content-Length: " & telo.Length & vbCrLf & vbCrLf
+        Return If(zvlast, Http(hlavicky, 8080, telo), Http(hlavicky & telo))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -27,7 +27,8 @@ Public Class ServerTests
     Sub SaveAppendsDecodedFieldsToLog()
         Spust()
         Dim pred As String = If(IO.File.Exists("log.txt"), IO.File.ReadAllText("log.txt"), "")
-        Assert.Contains("Požadavek byl uložen", Posli("action=savepoz&vaha=12.5&radek1=Nov%C3%A1k&radek2=b&radek3=c"))
+        ' The body comes in its own segment, after the headers.
+        Assert.Contains("Požadavek byl uložen", Posli("action=savepoz&vaha=12.5&radek1=Nov%C3%A1k&radek2=b&radek3=c", True))
         Dim pridano As String = IO.File.ReadAllText("log.txt").Substring(pred.Length)
         Assert.StartsWith("Požadavek " & Now.ToLongDateString & vbCrLf, pridano)
         Assert.Contains("vaha : 12.5" & vbCrLf & "radek1 : Novák" & vbCrLf & "radek2 : b" & vbCrLf & "radek3 : c" & vbCrLf, pridano)
