@@ -371,8 +371,8 @@ Public Class Form1
         Catch ex As Exception
 
 
-            ' Any failure while answering ends the whole application.
-            Application.Exit()
+            ' A failure while answering, such as a client that went away, ends only this answer.
+            Exit Sub
 
         End Try
 
