@@ -67,7 +67,8 @@ Class MyResponse
                             Dim pomi() As String = pomip.Split("&")
                             For Each pom As String In pomi
                                 pom = HttpUtility.UrlDecode(pom)
-                                Dim pomiii() As String = pom.Split("=")
+                                ' A field without "=" gets an empty value, and an "=" in a value stays in it.
+                                Dim pomiii() As String = If(pom.Contains("="), pom, pom & "=").Split({"="c}, 2)
                                 params.Add(pomiii)
                                 If pomiii(0).ToLower.Trim = "action" Then action = pomiii(1)
                             Next
@@ -78,7 +79,7 @@ Class MyResponse
                         Dim pomip() As String = data.Split("&")
                         For Each pom As String In pomip
                             pom = HttpUtility.UrlDecode(pom)
-                            Dim pomiii() As String = pom.Split("=")
+                            Dim pomiii() As String = If(pom.Contains("="), pom, pom & "=").Split({"="c}, 2)
                             params.Add(pomiii)
                             If pomiii(0).ToLower.Trim = "action" Then action = pomiii(1).Trim.ToLower
                         Next
@@ -125,9 +126,9 @@ Class MyResponse
                             serverResponse = firstForm
                         End If
                     Catch ex As Exception
-                        retString = "HTTP/1.1 404 Not Found"
+                        retString = "HTTP/1.1 500 Internal Server Error"
                         contentType = "text/html"
-                        serverResponse = "404 Error <br><pre>" & ex.Message & "</pre>"
+                        serverResponse = "500 Error <br><pre>" & ex.Message & "</pre>"
                     End Try
 
                     Dim serverHeader As String
@@ -150,6 +151,12 @@ Class MyResponse
 
                     networkStream.Close()
                     clientSocket.Close()
+                Else
+                    ' Other methods, such as HEAD, are answered without a page, and the connection ends.
+                    sendBytes = System.Text.Encoding.UTF8.GetBytes("HTTP/1.1 501 Not Implemented" & vbCrLf & "Content-Length: 0" & vbCrLf & vbCrLf)
+                    networkStream.Write(sendBytes, 0, sendBytes.Length)
+                    clientSocket.Close()
+                    RetVal = True
                 End If
             Catch ex As Exception
                 Console.WriteLine("Client " & clientNo & vbCr & ex.ToString)

@@ -27,25 +27,17 @@ Public Class ServerTests
     Sub SaveAppendsDecodedFieldsToLog()
         Spust()
         Dim pred As String = If(IO.File.Exists("log.txt"), IO.File.ReadAllText("log.txt"), "")
-        ' The body comes in its own segment, after the headers.
-        Assert.Contains("Požadavek byl uložen", Posli("action=savepoz&vaha=12.5&radek1=Nov%C3%A1k&radek2=b&radek3=c", True))
+        ' The body comes in its own segment, after the headers; an "=" in a value and a field without one are kept.
+        Assert.Contains("Požadavek byl uložen", Posli("action=savepoz&vaha=12.5&radek1=Nov%C3%A1k&radek2=x%3Dy&radek3", True))
         Dim pridano As String = IO.File.ReadAllText("log.txt").Substring(pred.Length)
         Assert.StartsWith("Požadavek " & Now.ToLongDateString & vbCrLf, pridano)
-        Assert.Contains("vaha : 12.5" & vbCrLf & "radek1 : Novák" & vbCrLf & "radek2 : b" & vbCrLf & "radek3 : c" & vbCrLf, pridano)
+        Assert.Contains("vaha : 12.5" & vbCrLf & "radek1 : Novák" & vbCrLf & "radek2 : x=y" & vbCrLf & "radek3 : " & vbCrLf, pridano)
         ' A log that another writer holds is not written, and the answer says so.
         Using New IO.FileStream("log.txt", IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.None)
             Dim odpoved As String = Posli("action=savepoz&vaha=12.5&radek1=a&radek2=b&radek3=c")
             Assert.Contains("<h1>Nepodařilo se uložit data</h1>", odpoved)
             Assert.DoesNotContain("uložen", odpoved)
         End Using
-    End Sub
-
-    <Fact>
-    Sub FieldWithoutValueAnswers404WithMessage()
-        Spust()
-        Dim odpoved As String = Posli("action=savepoz&vaha")
-        Assert.StartsWith("HTTP/1.1 404 Not Found", odpoved)
-        Assert.Matches("<pre>.+</pre>", odpoved)
     End Sub
 
     <Fact>
