@@ -120,7 +120,7 @@ Class MyResponse
                                     oWr.Dispose()
                                 End SyncLock
                             Catch ex As Exception
-                                serverResponse = "<html><head><title>Scale WWW DEMO</title><meta http-equiv='content-type' content='text/html; charset=utf-8'></head><body><h1>Nepodařilo se uložit data</h1><form enctype='application/x-www-form-urlencoded' method='post'><input type='submit' value='Zpět'></form></body></html>"
+                                serverResponse = htmlHeader & "<h1>Nepodařilo se uložit data</h1><form enctype='application/x-www-form-urlencoded' method='post'><input type='submit' value='Zpět'></form>" & htmlFooter
                             End Try
                         Else
                             serverResponse = firstForm
