@@ -77,7 +77,7 @@ Public Class Form1
     Dim tListener As TcpListener
     Dim MonetworkStream As NetworkStream
     Const MoBUFFER_SIZE As Integer = 2048
-    Dim MoBuffer(2048) As Byte
+    Dim MoBuffer(MoBUFFER_SIZE) As Byte
     Dim Motext_buffer As String
 
 
@@ -89,7 +89,7 @@ Public Class Form1
             tListener.Start()
         Catch ex As SocketException
             ' The port is taken or not allowed; "Zastavit" then lets another port be chosen.
-            MsgBox("Nelze poslouchat na portu " & Format(myPort, "") & "!", MsgBoxStyle.Information)
+            MsgBox("Nelze poslouchat na portu " & myPort & "!", MsgBoxStyle.Information)
             Exit Sub
         End Try
         Do
@@ -123,7 +123,7 @@ Public Class Form1
             tListener.Start()
 
         Catch
-            MsgBox("Nelze poslouchat na portu " & Format(myPort, "") & "!", MsgBoxStyle.Information)
+            MsgBox("Nelze poslouchat na portu " & myPort & "!", MsgBoxStyle.Information)
             Exit Sub
         End Try
 
@@ -144,7 +144,7 @@ Public Class Form1
 
             MonetworkStream = Motcp.GetStream
 
-            ' MoBuffer(2048) holds 2049 bytes, so reading MoBUFFER_SIZE (2048) bytes always fits.
+            ' MoBuffer(MoBUFFER_SIZE) holds MoBUFFER_SIZE + 1 bytes, so reading MoBUFFER_SIZE bytes always fits.
             MonetworkStream.BeginRead(MoBuffer, 0, MoBUFFER_SIZE, New System.AsyncCallback(AddressOf CtiData), Nothing)
 
 
@@ -270,9 +270,7 @@ Public Class Form1
         Try
 
 
-            Dim Data(prikaz.Length - 1) As Byte
-
-            Data = System.Text.Encoding.Default.GetBytes(prikaz)
+            Dim Data() As Byte = System.Text.Encoding.Default.GetBytes(prikaz)
 
 
             MonetworkStream.Write(Data, 0, Data.Length)
@@ -300,17 +298,8 @@ Public Class Form1
 
         listener = New HttpListener
 
-        Dim Listery As New ArrayList
-
         ' The "+" prefix matches any host name. Prefixes must end with "/".
-        Listery.Add("http://+:" & myPort & "/")
-
-
-        For Each s As String In Listery
-
-            listener.Prefixes.Add(s)
-
-        Next
+        listener.Prefixes.Add("http://+:" & myPort & "/")
 
 
         listener.Start()
