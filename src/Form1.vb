@@ -21,9 +21,9 @@ Public Class Form1
 
     Private sproto As Integer = 1
 
-    Private isR As Boolean = False
+    Private isRunning As Boolean = False
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        If isR Then
+        If isRunning Then
             tListener.Stop()
             stat.BackColor = System.Drawing.Color.IndianRed
             stat.Text = "Server: Neběží"
@@ -32,7 +32,7 @@ Public Class Form1
             PortSrv.Enabled = True
             PortCom.Enabled = True
             Proto.Enabled = True
-            isR = False
+            isRunning = False
         Else
             ' disable settings
             PortSrv.Enabled = False
@@ -49,7 +49,7 @@ Public Class Form1
             ' "80" or "8080" converts implicitly to Integer.
             ServerHttp(PortSrv.Text)
             StartServer()
-            isR = True
+            isRunning = True
         End If
 
     End Sub
@@ -307,11 +307,11 @@ Public Class Form1
 
         While Form1.runServer
 
-            Dim display As IAsyncResult = listener.BeginGetContext(AddressOf AsynchronousListenerCallback, listener)
+            Dim result As IAsyncResult = listener.BeginGetContext(AddressOf AsynchronousListenerCallback, listener)
 
             ' Waits for each request before posting the next, so requests are handled one at a
             ' time.
-            display.AsyncWaitHandle.WaitOne()
+            result.AsyncWaitHandle.WaitOne()
 
 
         End While

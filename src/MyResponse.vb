@@ -63,25 +63,25 @@ Class MyResponse
                     Dim params As New ArrayList
                     For j As Integer = 0 To parts.Count - 1
                         If parts(j).IndexOf("?") >= 0 Then
-                            Dim pomip As String = parts(j).Replace("?", "")
-                            Dim pomi() As String = pomip.Split("&")
-                            For Each pom As String In pomi
-                                pom = HttpUtility.UrlDecode(pom)
+                            Dim dotaz As String = parts(j).Replace("?", "")
+                            Dim polozky() As String = dotaz.Split("&")
+                            For Each polozka As String In polozky
+                                polozka = HttpUtility.UrlDecode(polozka)
                                 ' A field without "=" gets an empty value, and an "=" in a value stays in it.
-                                Dim pomiii() As String = If(pom.Contains("="), pom, pom & "=").Split({"="c}, 2)
-                                params.Add(pomiii)
-                                If pomiii(0).ToLower.Trim = "action" Then action = pomiii(1)
+                                Dim nazevHodnota() As String = If(polozka.Contains("="), polozka, polozka & "=").Split({"="c}, 2)
+                                params.Add(nazevHodnota)
+                                If nazevHodnota(0).ToLower.Trim = "action" Then action = nazevHodnota(1)
                             Next
                         End If
                     Next
 
                     If data.Count > 0 Then
-                        Dim pomip() As String = data.Split("&")
-                        For Each pom As String In pomip
-                            pom = HttpUtility.UrlDecode(pom)
-                            Dim pomiii() As String = If(pom.Contains("="), pom, pom & "=").Split({"="c}, 2)
-                            params.Add(pomiii)
-                            If pomiii(0).ToLower.Trim = "action" Then action = pomiii(1).Trim.ToLower
+                        Dim polozky() As String = data.Split("&")
+                        For Each polozka As String In polozky
+                            polozka = HttpUtility.UrlDecode(polozka)
+                            Dim nazevHodnota() As String = If(polozka.Contains("="), polozka, polozka & "=").Split({"="c}, 2)
+                            params.Add(nazevHodnota)
+                            If nazevHodnota(0).ToLower.Trim = "action" Then action = nazevHodnota(1).Trim.ToLower
                         Next
                     End If
 
@@ -107,8 +107,8 @@ Class MyResponse
                             serverResponse = "<html><head><title>Scale WWW DEMO</title><meta http-equiv='content-type' content='text/html; charset=utf-8'></head><body><h1>Požadavek byl uložen</h1><form enctype='application/x-www-form-urlencoded' method='post'><input type='submit' value='Pokračovat'></form></body></html>"
                             logStr &= "Požadavek " & Now.ToLongDateString & vbCrLf
                             For i As Integer = 0 To params.Count - 1
-                                Dim pomi() As String = params.Item(i)
-                                logStr = logStr & pomi(0) & " : " & pomi(1) & vbCrLf
+                                Dim nazevHodnota() As String = params.Item(i)
+                                logStr = logStr & nazevHodnota(0) & " : " & nazevHodnota(1) & vbCrLf
                             Next
 
                             Try
